@@ -122,7 +122,7 @@ namespace IxnoTix
         public static extern int DcamGetDeviceState(int nDevID, ref int pState);
 
         /// <summary>
-        /// Returns width and height by reference. ReadSettingsFromHardware passes imageWidth and
+        /// Returns width and height by reference. OpenComm passes imageWidth and
         /// imageHeight straight in, and the capture buffer and spectrum length are both sized from
         /// them.
         /// </summary>
@@ -614,7 +614,7 @@ namespace IxnoTix
         public string cameraArrayType = null;
         public string cameraVersion = null;
         /// <summary>
-        /// Filled by DcamGetImageSize in ReadSettingsFromHardware. Until then both values are 0.
+        /// Filled by DcamGetImageSize in OpenComm. Until then both values are 0.
         /// </summary>
         public int imageWidth = 0;
         public int imageHeight = 0;
@@ -817,6 +817,9 @@ namespace IxnoTix
                 throw new Exception("Radoma1220Class.DcamOpen(" + _deviceId + ") failed with errocode=" + devId);
             }
             _deviceId = devId;
+            // imageWidth and imageHeight must be read here before any scan, since MultiUnitStart
+            // sizes its buffer and GetSpectraSize its result from them.
+            IsError(DcamGetImageSize(_deviceId, ref imageWidth, ref imageHeight));
 
             // SetDefaults runs before either branch below. A read-back therefore reports the
             // defaults it just wrote, while a write replaces them with the cached values.
@@ -1026,7 +1029,7 @@ namespace IxnoTix
         #region CCD feedback
 
         /// <summary>
-        /// Throws when not alive. Reads the device type and version strings, image size and bit
+        /// Throws when not alive. Reads the device type and version strings and bit
         /// depth, then refreshes each cached setting through its getter, and finally the
         /// integration time in milliseconds.
         /// </summary>
@@ -1043,9 +1046,6 @@ namespace IxnoTix
             IsError(DcamGetDeviceInformation(_deviceId, DCAM_DEVINF_VERSION, buff, buff.Length));
             cameraVersion = GetString(buff);
 
-            // imageWidth and imageHeight must be read here before any scan, since MultiUnitStart
-            // sizes its buffer and GetSpectraSize its result from them.
-            IsError(DcamGetImageSize(_deviceId, ref imageWidth, ref imageHeight));
             IsError(DcamGetBitPerPixel(_deviceId, ref bitSize));            
 
             GetCCDType();

@@ -98,7 +98,7 @@ namespace IxnoTix
 			CSDACQ32MP.LLErrorCode myerror;
 			double it;
 
-			retVal = mysdacq32mp.OpenOperationElectronicsDeviceEx(0, 6, _deviceID);
+			retVal = mysdacq32mp.OpenOperationElectronicsDeviceEx(0, 6, _deviceID, 0, 0);
 			if (retVal != ERR_OK) {
 				myerror = new CSDACQ32MP.LLErrorCode ();
 				retVal = mysdacq32mp.GetErrorCode (ref myerror);

@@ -125,7 +125,7 @@ namespace IxnoTix
                     // [Gain 2.06] [Outside Temp 23.82] [Inside Temp 25.45]
                     if(line.Contains("["))
                     {
-                        string rhs = line.Substring(line.IndexOf("["));
+                        string rhs = line.Substring(line.IndexOf("[") + 1);
                         rhs = rhs.Substring(0,rhs.IndexOf("]"));
 
                         string lhs = line.Substring(0,line.IndexOf("[")).Trim();

@@ -113,7 +113,7 @@ namespace DorteLio
         protected virtual string getNewFilename()
         {
             string dttmstr = DateTime.Now.ToString(dttmFilenameFmt);
-            return Dirname + "\\" + Name + "-" + dttmstr + "." + Extension;
+            return Path.Combine(Dirname, Name + "-" + dttmstr + "." + Extension);
         }
 
         /// <summary>
