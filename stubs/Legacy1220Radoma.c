@@ -5,7 +5,8 @@
  * electronic shutter mode is 1, light in proportion to exposure time and gain, a tenth of it
  * with the ND filter in (spectrometer.h). Exposure times are in ms, as Legacy1220Class passes
  * them. The unit holds no background of its own, so GS1220_SetBackgroundClear has nothing to
- * clear. Only the functions that Legacy1220Class calls; an unopened unit answers 0.
+ * clear. Only the functions that Legacy1220Class calls; an unopened unit, and a gain outside 1 to
+ * 4, are answered with 0.
  */
 #include "spectrometer.h"
 
@@ -56,8 +57,16 @@ int GS1220_SetDefaults(void)
 void GS1220_SetBackgroundClear(void) {}
 
 #define SET(Name, field) int GS1220_Set##Name(int v) { unit_t *u = opened(); if (!u) return 0; u->field = v; return 1; }
-SET(Gain, gain) SET(Offset, offset) SET(MPP, mpp) SET(ElectronicShutterMode, esmode)
+SET(Offset, offset) SET(MPP, mpp) SET(ElectronicShutterMode, esmode)
 SET(TriggerMode, trigmode) SET(TriggerPolarity, trigpol)
+/* gains are 1 to 4; any other is refused and the unit keeps its gain */
+int GS1220_SetGain(int gain)
+{
+    unit_t *u = opened();
+    if (!u || gain < 1 || gain > 4) return 0;
+    u->gain = gain;
+    return 1;
+}
 int GS1220_GetGain(void) { unit_t *u = opened(); return u ? u->gain : 0; }
 int GS1220_GetOffset(void) { unit_t *u = opened(); return u ? u->offset : 0; }
 int GS1220_GetTriggerMode(int *mode) { unit_t *u = opened(); if (!u) return 0; *mode = u->trigmode; return 1; }
