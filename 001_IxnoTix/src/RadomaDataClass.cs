@@ -128,6 +128,7 @@ namespace IxnoTix
                 {
                     _stats.min = Amplitudes[0];
                     _stats.max = Amplitudes[0];
+                    maxAtNdx = 0;
                     for (int i = 0; i < Amplitudes.Length; i++)
                     {
                         if (Amplitudes[i] < _stats.min)

@@ -1,4 +1,6 @@
+using System;
 using System.IO;
+using System.Xml.Linq;
 using DorteLio;
 using IxnoTix;
 using Xunit;
@@ -39,6 +41,60 @@ namespace IxnoTix.Tests
             Assert.Equal(written.SpectralBandLimitStart, read.SpectralBandLimitStart);
             Assert.Equal(written.SpectralBandLimitEnd, read.SpectralBandLimitEnd);
             File.Delete(path);
+        }
+    
+        [Fact]
+        public void ScanSettingsXmlReadsBackThroughAMessage()
+        {
+            var written = new RadomaScanSettingsClass { RunAutoIT = true, MaximumCount = 50000, IntegrationTime = 7.5F,
+                ShutterDelayMs = 15, ApplyCalibration = CalibrationEnum.CAL_WAVE, SpectralBandLimitEnd = 800F };
+            XElement xml = MessageClass.Parse(written.ScanSettingsToXml().ToString());
+            var read = new RadomaScanSettingsClass();
+            read.UpdateFromXml(xml);
+            Assert.True(read.RunAutoIT);
+            Assert.Equal(50000, read.MaximumCount);
+            Assert.Equal(7.5F, read.IntegrationTime);
+            Assert.Equal(15, read.ShutterDelayMs);
+            Assert.Equal(CalibrationEnum.CAL_WAVE, read.ApplyCalibration);
+            Assert.Equal(800F, read.SpectralBandLimitEnd);
+
+            read.UpdateFromXml(null);
+            Assert.Equal(50000, read.MaximumCount);
+            read.UpdateFromXml(new XElement("ScanSettings", new XElement("MaximumCount", "many")));
+            Assert.Equal(50000, read.MaximumCount);
+            Assert.Equal(CalibrationEnum.NONE, read.ApplyCalibration);
+        }
+
+        [Fact]
+        public void CalibrationModeFromStringKnowsTheModesAndFallsBackToNone()
+        {
+            Assert.Equal(CalibrationEnum.CAL_AMP, RadomaScanSettingsClass.CalibrationModeFromString("CAL_AMP"));
+            Assert.Equal(CalibrationEnum.CAL_WAVE, RadomaScanSettingsClass.CalibrationModeFromString("CAL_WAVE"));
+            Assert.Equal(CalibrationEnum.NONE, RadomaScanSettingsClass.CalibrationModeFromString("cal_amp"));
+            Assert.Equal(CalibrationEnum.NONE, RadomaScanSettingsClass.CalibrationModeFromString(null));
+        }
+
+        [Fact]
+        public void LightTouchSettingsFileSetsDelayBandAndTargetCounts()
+        {
+            using (new TempDirectory())
+            {
+                var settings = new RadomaScanSettingsClass();
+                Assert.Equal("(not found)", settings.GetFileStatus());
+                File.WriteAllLines("WELBETIX_Settings.txt", new[] {
+                    "; settings", "700;WELBETIX Shutter Delay (ms)", "1;WELBETIX Apply Spectral Band Limit",
+                    "380.5;WELBETIX Spectral Band Limit Start Wavelength", "x;WELBETIX Spectral Band Limit End Wavelength",
+                    "52000;WELBETIX Auto ET - Target Counts", "no separator" });
+                settings.ReadLightTouchSettings();
+                Assert.Equal(700, settings.ShutterDelayMs);
+                Assert.True(settings.ApplySpectralBandLimit);
+                Assert.Equal(380.5F, settings.SpectralBandLimitStart);
+                Assert.Equal(-1F, settings.SpectralBandLimitEnd);
+                Assert.Equal(52000, settings.MaximumCount);
+
+                settings.Filename = "WELBETIX_Settings.txt";
+                Assert.StartsWith("last write: ", settings.GetFileStatus());
+            }
         }
     }
 }

@@ -499,19 +499,13 @@ namespace TeldeRo
 
             for (i = 0; i < interpolatedDataLength; i++)
             {
-                if (i == 0)
+                if (i == 0 && interpolatedWavelengths[i] < rawDataWavelengths[0])
                 {
-                    if (interpolatedWavelengths[i] < rawDataWavelengths[i])
-                    {
-                        interpolatedData[i] = rawData[i];
-                    }
+                    interpolatedData[i] = rawData[0];
                 }
-                else if (i == (interpolatedDataLength - 1))
+                else if (i == (interpolatedDataLength - 1) && interpolatedWavelengths[i] > rawDataWavelengths[rawDataLength - 1])
                 {
-                    if (interpolatedWavelengths[i] > rawDataWavelengths[i])
-                    {
-                        interpolatedData[i] = rawData[i];
-                    }
+                    interpolatedData[i] = rawData[rawDataLength - 1];
                 }
                 else
                 {
