@@ -90,8 +90,8 @@ namespace IxnoTix.Tests
                 string[] lines = WaitForLines(log.Filename, 3);
                 Assert.Equal("Log", Path.GetDirectoryName(log.Filename));
                 Assert.Equal("log of unit", lines[0]);
-                Assert.EndsWith(" first", lines[1]);
-                Assert.EndsWith(" ERROR: second", lines[2]);
+                Assert.Single(lines, l => l.EndsWith(" first"));   // each line is written by its own task
+                Assert.Single(lines, l => l.EndsWith(" ERROR: second"));
                 DateTime.ParseExact(lines[1].Substring(0, 19), log.dttmLogFmt, null);
 
                 LoggerClass.WriteLine("from anywhere");   // into Log/Log-<time>.log
@@ -116,7 +116,7 @@ namespace IxnoTix.Tests
                 log.LogLine("a line longer than ten bytes", false);
                 WaitForLines(first, 2);
                 log.LogLine("next", false);
-                Thread.Sleep(50);
+                for (int t = 0; t < 100 && log.Filename == first; t++) Thread.Sleep(50);
                 Assert.NotEqual(first, log.Filename);
                 Assert.EndsWith(" next", WaitForLines(log.Filename, 2)[1]);
                 Assert.Equal(2, Directory.GetFiles("logs").Length);
