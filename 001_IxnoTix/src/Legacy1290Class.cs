@@ -248,7 +248,7 @@ namespace IxnoTix
         }
 
         public Legacy1290Class(DeviceInfoStruct dev)
-            :this(dev.deviceID, "Legacy1290_"+dev.deviceID.ToString()+".ini")
+            :this(dev.deviceID, "Legacy1290Class_"+dev.deviceID.ToString()+".ini")
         {
 
         }

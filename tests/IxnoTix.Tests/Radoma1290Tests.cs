@@ -92,6 +92,19 @@ namespace IxnoTix.Tests
         }
 
         [Fact]
+        public void Legacy1290SettingsSavedUnderItsOwnNameLoadForItsDevice()
+        {
+            using (new TempDirectory())
+            {
+                DeviceInfoStruct dev = Legacy1290Class.GetConnectedDeviceInfo()[0];
+                var saved = new Legacy1290Class(dev);
+                saved.ScanSettings.IntegrationTime = 42;
+                saved.SaveSettings();
+                Assert.Equal(42, new Legacy1290Class(dev).ScanSettings.IntegrationTime);
+            }
+        }
+
+        [Fact]
         public void AMissingUnitCannotBeOpened()
         {
             var ex = Assert.Throws<Exception>(() => new Radoma1290Class(5).OpenComm());
