@@ -245,19 +245,5 @@ namespace IxnoTix.Tests
             Assert.False(rad.IsConnected());
             Assert.Throws<Exception>(() => rad.SimpleScan());
         }
-
-        private class ScanListener : RadomaScanListenerInterface
-        {
-            private readonly Action _told;
-            public ScanListener(Action told) { _told = told; }
-            public void ScanComplete() { _told(); }
-        }
-
-        private class ConfigListener : RadomaConfigListenerInterface
-        {
-            private readonly Action _told;
-            public ConfigListener(Action told) { _told = told; }
-            public void ConfigChanged() { _told(); }
-        }
     }
 }

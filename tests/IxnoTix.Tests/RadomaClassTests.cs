@@ -15,7 +15,7 @@ namespace IxnoTix.Tests
         {
             var rad = new Radoma1290Class(1);
             int told = 0;
-            rad.ScanCompleteListeners.Add(new Listener(() => told++));
+            rad.ScanCompleteListeners.Add(new ScanListener(() => told++));
             rad.OpenComm();
             try
             {
@@ -165,13 +165,6 @@ namespace IxnoTix.Tests
                 Assert.Equal(20, spf.IT, 3);
                 Assert.True(spf.Amplitudes.Max() > 10 * Dark);
             }
-        }
-
-        private class Listener : RadomaScanListenerInterface
-        {
-            private readonly Action _told;
-            public Listener(Action told) { _told = told; }
-            public void ScanComplete() { _told(); }
         }
     }
 }
