@@ -50,9 +50,11 @@ static unit_t *opened(int id, const char *func)
     return &units[id - 1];
 }
 
+static int allocated(const int *ch) { return *ch >= 1 && *ch < NCHANNELS && channelDevice[*ch]; }
+
 static unit_t *channelUnit(const int *ch, const char *func)
 {
-    if (*ch < 0 || *ch >= NCHANNELS || !channelDevice[*ch]) { fail(func, 3, 0); return NULL; } /* no such channel */
+    if (!allocated(ch)) { fail(func, 3, 0); return NULL; } /* no such channel */
     return opened(channelDevice[*ch], func);
 }
 
@@ -108,7 +110,7 @@ int SDACQMP_AllocRawData(int *ch)
 
 int SDACQMP_FreeRawData(int *ch)
 {
-    if (*ch < 1 || *ch >= NCHANNELS || !channelDevice[*ch]) return fail(__func__, 3, 0);
+    if (!allocated(ch)) return fail(__func__, 3, 0);
     channelDevice[*ch] = 0;
     return 0;
 }
@@ -116,7 +118,7 @@ int SDACQMP_FreeRawData(int *ch)
 int SDACQMP_ParaSetMapping(int *ch, int channel, int id)
 {
     if (!opened(id, __func__)) return -1;
-    if (*ch < 1 || *ch >= NCHANNELS || !channelDevice[*ch]) return fail(__func__, 3, id);
+    if (!allocated(ch)) return fail(__func__, 3, id);
     channelDevice[*ch] = id;
     return 0;
 }
@@ -168,20 +170,15 @@ static int setIntegrationTime(double *ms, double max, int id, const char *func)
     return 0;
 }
 int SDACQMP_ParaSetIntegrationTime(double *ms, int id) { return setIntegrationTime(ms, 6500, id, __func__); }
-int SDACQMP_ParaSetIntegrationTime2(int *ms, int id)
+static int setWholeIntegrationTime(int *ms, double max, int id, const char *func)
 {
     double d = *ms;
-    int r = setIntegrationTime(&d, 65000, id, __func__);
+    int r = setIntegrationTime(&d, max, id, func);
     *ms = (int)d;
     return r;
 }
-int SDACQMP_ParaSetIntegrationTime3(int *ms, int id)
-{
-    double d = *ms;
-    int r = setIntegrationTime(&d, 520000, id, __func__);
-    *ms = (int)d;
-    return r;
-}
+int SDACQMP_ParaSetIntegrationTime2(int *ms, int id) { return setWholeIntegrationTime(ms, 65000, id, __func__); }
+int SDACQMP_ParaSetIntegrationTime3(int *ms, int id) { return setWholeIntegrationTime(ms, 520000, id, __func__); }
 
 int SDACQMP_GetSpectra(int id)
 {
