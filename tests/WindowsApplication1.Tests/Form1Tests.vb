@@ -76,6 +76,26 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
+    Public Sub ContinuousScanCountsScansUntilTheSecondClick()
+        Using driver As New FormDriver()
+            driver.Connect()
+            Dim timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    If driver.Number("TBScanCount") > 0 Then
+                        timer.Stop()
+                        driver.Click("BScanContinuous")   ' the user's second click, handled inside the loop
+                    End If
+                End Sub
+            timer.Start()
+            driver.Click("BScanContinuous")
+            timer.Dispose()
+            Assert.Equal("Continuous Scan", driver.Form.BScanContinuous.Text)
+            Assert.True(driver.Number("TBScanCount") > 0)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BackgroundScanIsSubtractedUntilItIsCleared()
         Using driver As New FormDriver()
             Dim form As Form1 = driver.Form
