@@ -89,7 +89,8 @@ SET(LineTime, linetime) GET(LineTime, linetime)
 SET(OperatingMode, opmode)
 SET(LEDOperatingMode, ledmode)
 
-/* Internal triggering captures at once; an external trigger never comes, so that capture stays pending. */
+/* size is the buffer's size in bytes. Internal triggering captures at once; an external trigger
+   never comes, so that capture stays pending. */
 int DcamCaptureEx(int id, unsigned short *buf, int size)
 {
     unit_t *u = opened(id);
@@ -98,7 +99,7 @@ int DcamCaptureEx(int id, unsigned short *buf, int size)
     if (u->trigmode != 0) return 1;
     double dark = SIM_DARK + u->offset;
     double light = u->eshutter ? 0 : SIM_COUNTS_PER_MS * u->exposure / CLOCKS_PER_MS * u->gain;
-    int n = WIDTH * HEIGHT < size ? WIDTH * HEIGHT : size;
+    int n = WIDTH * HEIGHT < size / 2 ? WIDTH * HEIGHT : size / 2;
     for (int i = 0; i < n; i++)
         buf[i] = i < HEADER || i >= HEADER + 2048 ? (unsigned short)dark
                                                   : (unsigned short)sim_counts(dark, light, i - HEADER, 2048);

@@ -3,10 +3,10 @@
  * libLegacy1220Radoma.so. It simulates one unit (device id 0) with a shutter / ND filter box on
  * index 0, deterministically: a frame of 2048 floats gives the dark level plus, while the
  * electronic shutter mode is 1, light in proportion to exposure time and gain, a tenth of it
- * with the ND filter in (spectrometer.h). Exposure times are in ms, as Legacy1220Class passes
- * them. The unit holds no background of its own, so GS1220_SetBackgroundClear has nothing to
- * clear. Only the functions that Legacy1220Class calls; an unopened unit, and a gain outside 1 to
- * 4, are answered with 0.
+ * with the ND filter in (spectrometer.h). Exposure times are in seconds. In external trigger
+ * mode no trigger comes, so GS1220_CaptureFrame fails with 0. The unit holds no background of its
+ * own, so GS1220_SetBackgroundClear has nothing to clear. Only the functions that Legacy1220Class
+ * calls; an unopened unit, and a gain outside 1 to 4, are answered with 0.
  */
 #include "spectrometer.h"
 
@@ -15,7 +15,7 @@
 
 typedef struct {
     int open, gain, offset, mpp, esmode, trigmode, trigpol, nd;
-    double exposure_ms;
+    double exposure_s;
     float frame[NPIXELS];
 } unit_t;
 
@@ -50,7 +50,7 @@ int GS1220_SetDefaults(void)
     unit_t *u = opened();
     if (!u) return 0;
     u->gain = 1; u->offset = 0; u->mpp = 0; u->esmode = 0; u->trigmode = 0; u->trigpol = 0;
-    u->exposure_ms = 10;
+    u->exposure_s = 0.01;
     return 1;
 }
 
@@ -72,12 +72,12 @@ int GS1220_GetOffset(void) { unit_t *u = opened(); return u ? u->offset : 0; }
 int GS1220_GetTriggerMode(int *mode) { unit_t *u = opened(); if (!u) return 0; *mode = u->trigmode; return 1; }
 int GS1220_GetTriggerPolarity(int *pol) { unit_t *u = opened(); if (!u) return 0; *pol = u->trigpol; return 1; }
 
-double GS1220_GetExposureTime(void) { unit_t *u = opened(); return u ? u->exposure_ms : 0; }
-int GS1220_SetExposureTime(double ms, int autoLineTime)
+double GS1220_GetExposureTime(void) { unit_t *u = opened(); return u ? u->exposure_s : 0; }
+int GS1220_SetExposureTime(double s, int autoLineTime)
 {
     unit_t *u = opened();
-    if (!u || ms <= 0) return 0;
-    u->exposure_ms = ms;
+    if (!u || s <= 0) return 0;
+    u->exposure_s = s;
     return 1;
 }
 
@@ -85,12 +85,16 @@ int GS1220_CaptureFrameStartAcquisition(void)
 {
     unit_t *u = opened();
     if (!u) return 0;
-    double light = u->esmode == 1 ? SIM_COUNTS_PER_MS * u->exposure_ms * u->gain * (u->nd ? 0.1 : 1) : 0;
+    double light = u->esmode == 1 ? SIM_COUNTS_PER_MS * u->exposure_s * 1000 * u->gain * (u->nd ? 0.1 : 1) : 0;
     for (int i = 0; i < NPIXELS; i++) u->frame[i] = (float)sim_counts(SIM_DARK + u->offset, light, i, NPIXELS);
     return 1;
 }
 int GS1220_CaptureFrameGetData(void) { return opened() ? 1 : 0; }
-int GS1220_CaptureFrame(void) { return GS1220_CaptureFrameStartAcquisition(); }
+int GS1220_CaptureFrame(void)
+{
+    unit_t *u = opened();
+    return u && u->trigmode != 0 ? 0 : GS1220_CaptureFrameStartAcquisition();
+}
 
 void GS1220_GetCaptureFrameData(float *cx, int *length)
 {

@@ -17,6 +17,7 @@ typedef struct { float X, Y, Z; } StrTriStim;
 typedef struct { float x, y, z; } Strciexyz;
 typedef struct { float u, v; } Struv;
 typedef struct { float radiance, irradiance, luminousFlux, photonFlux; } StrRadiometric;
+typedef struct { float NewAmplitudes[1024]; } StrNA;
 typedef struct { float mean, averagedeviation, standarddeviation, variance, skewness, kurtosis; } typ_moments;
 typedef struct { float Kelvin, InverseMilliKelvin, MPCD, Duv, Duv_u, Duv_v; } typ_CCTAnalysis;
 typedef struct { float L_star, a_star, b_star; } typ_Lab;
@@ -215,6 +216,28 @@ int DominantWavelength2(const Strciexyz *stimulus, const Strciexyz *illuminant, 
         return 1;
     }
     return 0;
+}
+
+/* For each wavelength in wlb, the value at the nearest wavelength of wla when it lies within
+ * 0.0001 nm, else the polynomial through up to seven points around that nearest one (Neville);
+ * -1 when either side has fewer than 4 points. */
+int Interpolate2(const float *wla, const float *ya, int na, const float *wlb, StrNA *yb, int nb)
+{
+    if (na < 4 || nb < 4 || nb > 1024) return -1;
+    for (int i = 0; i < nb; i++) {
+        int near = 0;
+        for (int j = 1; j < na; j++)
+            if (fabs(wlb[i] - wla[j]) < fabs(wlb[i] - wla[near])) near = j;
+        if (fabs(wlb[i] - wla[near]) < 0.0001) { yb->NewAmplitudes[i] = ya[near]; continue; }
+        int n1 = near - 3 < 0 ? 0 : near - 3, n2 = near + 3 < na ? near + 3 : na - 1;
+        double p[7];
+        for (int k = n1; k <= n2; k++) p[k - n1] = ya[k];
+        for (int m = 1; m <= n2 - n1; m++)
+            for (int k = n1; k <= n2 - m; k++)
+                p[k - n1] = ((wlb[i] - wla[k + m]) * p[k - n1] + (wla[k] - wlb[i]) * p[k - n1 + 1]) / (wla[k] - wla[k + m]);
+        yb->NewAmplitudes[i] = (float)p[0];
+    }
+    return 1;
 }
 
 int RadiometryCalc2(const float *wl, const float *data, int n, StrRadiometric *r)

@@ -616,19 +616,19 @@ namespace IxnoTix
         private static extern int SDACQMP_LS_SetFlashCounter(int l_IF_ID, int l_LS_ID, int l_counter);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Write_1", CallingConvention = CallingConvention.StdCall)]
-        private static extern int SDACQMP_I2C_Write_1(int l_device_address, [In, Out, MarshalAs(UnmanagedType.U1)] byte[] puc_wbuf, int l_bytes, int l_ID);
+        private static extern int SDACQMP_I2C_Write_1(int l_device_address, [In, Out] byte[] puc_wbuf, int l_bytes, int l_ID);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Read_1", CallingConvention = CallingConvention.StdCall)]
-        private static extern int SDACQMP_I2C_Read_1(int l_device_address, [In, Out, MarshalAs(UnmanagedType.U1)] byte[] puc_rbuf, int l_bytes, int l_ID);
+        private static extern int SDACQMP_I2C_Read_1(int l_device_address, [In, Out] byte[] puc_rbuf, int l_bytes, int l_ID);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Write_N", CallingConvention = CallingConvention.StdCall)]
-        private static extern int SDACQMP_I2C_Write_N(int l_device_address, [In, Out, MarshalAs(UnmanagedType.U1)] byte[] puc_wbuf, int l_index, int l_bytes, int l_ID);
+        private static extern int SDACQMP_I2C_Write_N(int l_device_address, [In, Out] byte[] puc_wbuf, int l_index, int l_bytes, int l_ID);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Read_N", CallingConvention = CallingConvention.StdCall)]
-        private static extern int SDACQMP_I2C_Read_N(int l_device_address, [In, Out, MarshalAs(UnmanagedType.U1)] byte[] puc_rbuf, int l_index, int l_bytes, int l_ID);
+        private static extern int SDACQMP_I2C_Read_N(int l_device_address, [In, Out] byte[] puc_rbuf, int l_index, int l_bytes, int l_ID);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Programming", CallingConvention = CallingConvention.StdCall)]
-        private static extern int SDACQMP_I2C_Programming(int l_device_address, [In, Out, MarshalAs(UnmanagedType.U1)] byte[] puc_wbuf, int l_index, int l_bytes, int l_ID);
+        private static extern int SDACQMP_I2C_Programming(int l_device_address, [In, Out] byte[] puc_wbuf, int l_index, int l_bytes, int l_ID);
 
         [DllImport(DLLFILENAME, EntryPoint = "SDACQMP_I2C_Read_EEPROM", CallingConvention = CallingConvention.StdCall)]
         private static extern int SDACQMP_I2C_Read_EEPROM(int l_device_address, [In, Out] byte[] puc_rbuf, int l_ID);
@@ -670,7 +670,7 @@ namespace IxnoTix
             p_errors.l_errorlevel = xErrorCode.l_errorlevel;
             p_errors.l_interfacenumber = xErrorCode.l_interfacenumber;
             sb.Append(xErrorCode.str_func_name, 0, 50);
-            p_errors.str_func_name = sb.ToString();
+            p_errors.str_func_name = sb.ToString().Split('\0')[0];
 
             return iRet;
         }

@@ -339,12 +339,12 @@ namespace IxnoTix
             ScanSettings.IntegrationTime = ms;
             if (GS1220_SetActiveDeviceId(_deviceId) != _deviceId)
                 return; // bad device Id
-            GS1220_SetExposureTime(ScanSettings.IntegrationTime, 1);
+            GS1220_SetExposureTime(ScanSettings.IntegrationTime / 1000.0, 1);
         }
         public override float GetIntegrationTime()
         {
             if (GS1220_SetActiveDeviceId(_deviceId) == _deviceId)
-                ScanSettings.IntegrationTime = (float)GS1220_GetExposureTime();
+                ScanSettings.IntegrationTime = (float)(GS1220_GetExposureTime() * 1000.0);
             return ScanSettings.IntegrationTime;
         }
         public override RadomaDataClass SimpleScan(bool notifyListeners = true, int timeout_ms = -1)
@@ -369,6 +369,7 @@ namespace IxnoTix
                 {
                     Console.WriteLine(ex);
                     Console.WriteLine(".SimpleScan() failed: " + gsErr + ". " + ex.Message);
+                    throw;
                 }
             }
             else
@@ -517,6 +518,7 @@ namespace IxnoTix
                 try
                 {
                     GS1220_Finish();
+                    mGS1220 = false;
                 }
                 catch (Exception ex)
                 {

@@ -22,7 +22,7 @@ namespace IxnoTix
 {
     /// <summary>
     /// Implements the base class's scan and settings contract for one camera. The device id field
-    /// starts as a list index and becomes the handle returned by DcamOpen once OpenComm runs.
+    /// starts as a device index and becomes the handle returned by DcamOpen once OpenComm runs.
     /// </summary>
     public class Radoma1220Class : RadomaClass, RadomaConfigInterface
     {
@@ -601,7 +601,7 @@ namespace IxnoTix
         public DateTime dttmScanEnd = DateTime.Now;
 
         /// <summary>
-        /// Holds the list index from the constructor until OpenComm replaces it with the id
+        /// Holds the device index from the constructor until OpenComm replaces it with the id
         /// returned by DcamOpen. Every Dcam call uses this field.
         /// </summary>
         protected int _deviceId = 0;
@@ -736,12 +736,13 @@ namespace IxnoTix
 
             _deviceId = cameraID;
 
-            // The id is used as an index into DeviceList, whose first use enumerates the hardware.
-            // An index outside the list keeps the default name and serial number "0".
-            if (0 <= _deviceId && _deviceId < DeviceList.Count)
+            // The id is a device index, looked up in DeviceList, whose first use enumerates the
+            // hardware. An index not in the list keeps the default name and serial number "0".
+            DeviceInfoStruct listed = DeviceList.Find(d => d.deviceNdx == _deviceId);
+            if (listed != null)
             {
-                devInfo = DeviceList[_deviceId];
-                serialNumber = DeviceList[_deviceId].serialNum;
+                devInfo = listed;
+                serialNumber = listed.serialNum;
                 _name = "TELSALIA-1220[" + _deviceId + "," + serialNumber + "]";
             }
 
@@ -821,8 +822,11 @@ namespace IxnoTix
             // sizes its buffer and GetSpectraSize its result from them.
             IsError(DcamGetImageSize(_deviceId, ref imageWidth, ref imageHeight));
 
-            // SetDefaults runs before either branch below. A read-back therefore reports the
-            // defaults it just wrote, while a write replaces them with the cached values.
+            // SetDefaults runs before either branch below and caches what it writes, so the
+            // settings loaded before OpenComm are kept aside. A read-back reports the defaults it
+            // just wrote, while a write replaces them with the kept values.
+            int gain = _SensorGain, offset = _SensorOffset, triggerMode = _TriggerMode, triggerPolarity = _TriggerPolarity;
+            bool mpp = _MPPMode;
             SetDefaults();
 
             if (PortExists(COMPort.PortName) && (ShutterEnabled || NDEnabled))
@@ -830,7 +834,10 @@ namespace IxnoTix
 
             // if filename and id known, then initialize Radoma1220 with setting data from file.            
             if (_settingsFilename != null)
+            {
+                _SensorGain = gain; _SensorOffset = offset; _MPPMode = mpp; _TriggerMode = triggerMode; _TriggerPolarity = triggerPolarity;
                 WriteSettingsToHardware();
+            }
             else
                 ReadSettingsFromHardware();
 
@@ -907,7 +914,7 @@ namespace IxnoTix
             DcamStop(_deviceId);
             dttmSimpleScanDcamStop = DateTime.Now;
 
-            if (IsError(DcamCaptureEx(_deviceId, MultiUnitBuffer, 4096)))
+            if (IsError(DcamCaptureEx(_deviceId, MultiUnitBuffer, MultiUnitBuffer.Length * sizeof(ushort))))
             {
                 throw new Exception("Radoma1220Class.SimpleScan() DcamCaptureEx() failed withd code: " + lastErr + ", " + GetCameraErrorMessage(lastErr));
             }
@@ -940,13 +947,13 @@ namespace IxnoTix
                     if (_TriggerMode != DCAM_TRIGMODE_INT)
                     {
                         // Elapsed time is measured from dttmScanStart, set in MultiUnitStart. For
-                        // example, with the default TriggerTimeoutMs of 10, an externally
-                        // triggered wait still unfinished 11 ms after the start throws.
+                        // example, with the default TriggerTimeoutMs of 10 and a 20 ms exposure, an
+                        // externally triggered wait still unfinished 31 ms after the start throws.
                         // Internal-trigger scans are never timed out here.
                         dttmScanEnd = DateTime.Now;
                         // ScanDuration and Timeout are in milliseconds
                         int ScanDuration = (int)((dttmScanEnd.Ticks - dttmScanStart.Ticks) / TimeSpan.TicksPerMillisecond);
-                        if (TriggerTimeoutMs < ScanDuration)
+                        if (TriggerTimeoutMs + ScanSettings.IntegrationTime < ScanDuration)
                         {
                             throw new Exception("Timeout on Triggered Scan");
                         }
@@ -1337,7 +1344,7 @@ namespace IxnoTix
         }
 
         // Available range is from 1 to 4, and higher value bring higher gain.
-        public int _SensorGain = 0;
+        public int _SensorGain = 1;
         /// <summary>
         /// The field is updated before the device write, so after a failed write the cached gain
         /// still holds the new value. A 0 return from DcamSetGain throws with the last error text.
@@ -1411,7 +1418,7 @@ namespace IxnoTix
         }
 
 
-        public bool _MPPMode = false;
+        public bool _MPPMode = true;
         /// <summary>
         /// A 0 return is tolerated when the last error text contains "normal termination", that is,
         /// when DcamGetLastError reports dcCode_Success. Any other code throws.
@@ -1778,9 +1785,9 @@ namespace IxnoTix
         }
 
         /// <summary>
-        /// Returns true when the device reports mode 1, and false when the device is not alive. The
-        /// cached enum is updated with the same mapping that SetElectronicShutter applies to its
-        /// argument.
+        /// Returns true when the device reports DCAM_CCDESHUTTER_OFF, which SetElectronicShutter(true)
+        /// sends, and false when the device is not alive. The cached enum is updated with the same
+        /// mapping that SetElectronicShutter applies to its argument.
         /// </summary>
         public bool GetElectronicShutter()
         {
@@ -1792,7 +1799,7 @@ namespace IxnoTix
                 {
                     throw new Exception("Radoma1220Class.DcamGetElectronicShutter() error: " + GetCameraErrorMessage());
                 }
-                result = (mode == 1) ? true : false;
+                result = (mode == DCAM_CCDESHUTTER_OFF) ? true : false;
             }
             _ElectronicShutterState = result ? CCDSHUTTEREnum.DCAM_CCDESHUTTER_OFF : CCDSHUTTEREnum.DCAM_CCDESHUTTER_ON;
             return result;

@@ -101,7 +101,7 @@ namespace IxnoTix
 			retVal = mysdacq32mp.OpenOperationElectronicsDeviceEx(0, 6, _deviceID, 0, 0);
 			if (retVal != ERR_OK) {
 				myerror = new CSDACQ32MP.LLErrorCode ();
-				retVal = mysdacq32mp.GetErrorCode (ref myerror);
+				mysdacq32mp.GetErrorCode (ref myerror);
 				throw (new System.Exception (GetName () + ".OpenComm() failed with err=" + retVal.ToString ()
 				+ " " + LLErrorCodeToString (myerror)));
 			}
@@ -121,6 +121,7 @@ namespace IxnoTix
 			retVal = mysdacq32mp.GetStoredIntegrationtime (ref _channelID, ref it);
 			ScanSettings.IntegrationTime = (float)it;
 
+			_connected = true;
 			UpdateWaveCalWithInternaleSettings ();
 			retVal = mysdacq32mp.ParaSetSensorWorkMode (0, 1, _deviceID);
 			retVal = mysdacq32mp.ParaSetAverageNumber (ref GS1290DevInfo.num_averages, _deviceID);
@@ -130,7 +131,6 @@ namespace IxnoTix
 																 //Set hardwire synchonization individually for each spectrometer. The output trigger (if enabled) becomes each time active,
 																 //when the integration time becomes shorter than actual hardware polling rate. Pin 7 of D connector, travel 4 ms.
 
-			_connected = true;
 			//set ini parameters
 			if (_settingsFilename != null)
 				WriteSettingsToHardware();

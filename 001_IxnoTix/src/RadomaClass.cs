@@ -54,15 +54,14 @@ namespace IxnoTix
                 }
                 else if (0 < filename.IndexOf("."))
                 {
-                    string[] file_parts = filename.Split('.');
-                    filename = file_parts[0] + ".cfg";
+                    filename = System.IO.Path.ChangeExtension(filename, ".cfg");
                     if (System.IO.File.Exists(filename))
                     {
                         ReadIni(new RadomaIniFile(filename, ";"));
                     }
                     else
                     {
-                        filename = file_parts[0] + ".txt";
+                        filename = System.IO.Path.ChangeExtension(filename, ".txt");
                         if (System.IO.File.Exists(filename))
                             ReadIni(new RadomaIniFile(filename, ";"));
                     }
@@ -76,6 +75,8 @@ namespace IxnoTix
                 _settingsFilename = ini.GetFilename();
             }
             List<string> itemList = ini.GetList(sectionname, "defectivePixelList");
+            for (int i = 0; 0 < itemList.Count && i < BadPixelLocation.Length; i++)
+                BadPixelLocation[i] = -1;
             for (int i = 0; i < itemList.Count; i++)
             {
                 if (i >= MAXDEFECTIVEPIXELS)

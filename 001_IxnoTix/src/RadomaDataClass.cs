@@ -61,7 +61,7 @@ namespace IxnoTix
             WaveUnits = source.WaveUnits;
         }
 
-        public double ScanMS { get { return dttmEnd.TimeOfDay.TotalMilliseconds - dttmStart.TimeOfDay.TotalMilliseconds; } }
+        public double ScanMS { get { return (dttmEnd - dttmStart).TotalMilliseconds; } }
         public int iLength { get { return Amplitudes != null ? Amplitudes.Length : 0; } }
 
         // ----------------------------------------------------------------------------
@@ -75,6 +75,7 @@ namespace IxnoTix
             catch (Exception ex)
             {
                 System.Console.WriteLine("RadomaDataClass.SaveAs(" + filename + "):" + ex.Message);
+                throw;
             }
         }
 
@@ -303,6 +304,7 @@ namespace IxnoTix
             ObraTorClass.Interpolate2(thisCopy.Wavelengths, thisCopy.Amplitudes, thisCopy.iLength, Wavelengths, ref Amplitudes, iLength);
             WaveUnits = source.WaveUnits;
             integrationMs = source.integrationMs;
+            ClearStats();
             return this;
         }
         public RadomaDataClass ExtractOverlap(RadomaDataClass source)
@@ -362,8 +364,8 @@ namespace IxnoTix
                     throw new Exception("! RadomaDataClass.FromXml() elements.Count() grew after creation!");
                 try
                 {
-                    float wavelength = float.Parse(pt.Attribute("Wavelength").Value);
-                    float amplitude = float.Parse(pt.Attribute("Amplitude").Value);
+                    float wavelength = float.Parse(pt.Attribute("Wavelength").Value, System.Globalization.CultureInfo.InvariantCulture);
+                    float amplitude = float.Parse(pt.Attribute("Amplitude").Value, System.Globalization.CultureInfo.InvariantCulture);
                     ret.Wavelengths[ndx] = wavelength;
                     ret.Amplitudes[ndx] = amplitude;
                     ndx++;

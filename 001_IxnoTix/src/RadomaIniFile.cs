@@ -17,6 +17,7 @@ namespace IxnoTix
 
         public RadomaIniFile(string filename, string commentDelimiter = ";")
         {
+            CommentDelimiter = commentDelimiter;
             _filename = filename;
             _sections.Clear();
             if (File.Exists(_filename))

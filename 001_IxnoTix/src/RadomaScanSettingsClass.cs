@@ -205,7 +205,7 @@ namespace IxnoTix
             CollectBackground = msg.GetElementBool("CollectBackground", CollectBackground);
             SubtractBackground = msg.GetElementBool("SubtractBackground", SubtractBackground);
             ShutterDelayMs = msg.GetElementInteger("ShutterDelay", ShutterDelayMs);
-            ApplyCalibration = CalibrationModeFromString(msg.GetElementValue("CalibrationMode"));
+            ApplyCalibration = CalibrationModeFromString(msg.GetElementValue("CalibrationMode") ?? ApplyCalibration.ToString());
             ApplySpectralBandLimit = msg.GetElementBool("ApplySpectralBandLimit", ApplySpectralBandLimit);
             SpectralBandLimitStart = msg.GetElementFloat("SpectralBandLimitStart", SpectralBandLimitStart);
             SpectralBandLimitEnd = msg.GetElementFloat("SpectralBandLimitEnd", SpectralBandLimitEnd);

@@ -69,7 +69,7 @@ namespace IxnoTix
 
                 StartWL = Wavelengths[0];
                 EndWL = Wavelengths[Wavelengths.Length - 1];
-                WLStep = (EndWL - StartWL) / (float)data.iLength;
+                WLStep = (EndWL - StartWL) / (float)(data.iLength - 1);
 
                 additionalLines["Timestamp"] = DateTime.Now.ToString();
                 Units = data.AmpUnits;
@@ -186,7 +186,7 @@ namespace IxnoTix
             if (!fileinfo.Directory.Exists)
                 fileinfo.Directory.Create();
 
-            using (StreamWriter file = new StreamWriter(FileName))
+            using (StreamWriter file = new StreamWriter(FileName, false, Encoding.GetEncoding(1252)))
             {
                 file.WriteLine(FirstLine);
 

@@ -6,9 +6,9 @@ namespace DorteLio
 {
     public class CSVClass
     {
-        private static FileStream fileStream;
-        private static StreamWriter writer;
-        private static StreamReader reader;
+        private FileStream fileStream;
+        private StreamWriter writer;
+        private StreamReader reader;
         public void OpenCSV(string Name)
         {
             try
@@ -24,6 +24,7 @@ namespace DorteLio
             catch (Exception error)
             {
                 Console.WriteLine(error);
+                throw;
             }
         }
         public string ReadLine()
@@ -57,8 +58,8 @@ namespace DorteLio
         {
             try
             {
-                reader.Close();
                 writer.Close();
+                reader.Close();
                 fileStream.Close();
             }
             catch (Exception error)

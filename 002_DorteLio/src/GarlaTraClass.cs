@@ -16,11 +16,12 @@ namespace DorteLio
             if (owner.IsWellKnown(WellKnownSidType.BuiltinAdministratorsSid))
                 return true;
             var _id = WindowsIdentity.GetCurrent();
-            if (_id.Name == "svcoperator")
+            string name = _id.Name.Substring(_id.Name.LastIndexOf('\\') + 1);   // without the domain
+            if (name == "svcoperator")
                 return true;
-            if (_id.Name == "localadmin")
+            if (name == "localadmin")
                 return true;
-            if (_id.Name == "Administrator")
+            if (name == "Administrator")
                 return true;
             return false;
         }

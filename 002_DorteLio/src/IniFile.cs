@@ -149,9 +149,9 @@ namespace DorteLio
         {
             if (_filename == null)
                 _filename = filename;
-            if (File.Exists(_filename))
+            if (File.Exists(filename))
             {
-                using (StreamReader sr = new StreamReader(_filename))
+                using (StreamReader sr = new StreamReader(filename))
                 {
                     string line = null;
                     while ((line = sr.ReadLine()) != null)
@@ -238,6 +238,8 @@ namespace DorteLio
                 double dval;
                 if (double.TryParse(sval, out dval))
                     val = (int)dval;
+                else
+                    val = defaultValue;
             }
             if (val < minValue) val = minValue;
             if (val > maxValue) val = maxValue;
@@ -287,7 +289,7 @@ namespace DorteLio
         /// <returns></returns>
         public DateTime GetDateTime(string sectionname, string key, DateTime defaultValue)
         {
-            DateTime dt = DateTime.Now;
+            DateTime dt = defaultValue;
             Dictionary<string, string> section = GetSection(sectionname);
             if (section == null) return defaultValue;
             if (!section.ContainsKey(key)) return defaultValue;

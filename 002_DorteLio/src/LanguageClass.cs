@@ -83,7 +83,7 @@ namespace DorteLio
             var filenamelist = GetLanguageFilenames();
             foreach (string f in filenamelist)
             {
-                LanguageDictionaryClass ldc = SelectLanguageFile(f);
+                LanguageDictionaryClass ldc = new LanguageClass().ReadLanguageFile(f);   // the current language stays
                 if (ldc == null)
                     continue;
                 if (english ==ldc.EnglishName)

@@ -145,7 +145,7 @@ namespace DorteLio
 
         public double GetFreeDiskSpacePct()
         {
-            DirectoryInfo dfi = new DirectoryInfo(Name);
+            DirectoryInfo dfi = new DirectoryInfo(Dirname);
             DriveInfo di = new DriveInfo(dfi.FullName.Substring(0, 1));
             double PercentAvailable = (double)di.AvailableFreeSpace / (double)di.TotalSize;
             return PercentAvailable;
@@ -164,8 +164,11 @@ namespace DorteLio
             {
                 Console.WriteLine(line);
             }
-            Task.Run(() => WriteLineDelegate(line)); //# default thread pool task.
+            lock (this)   // each line's task follows the one before, so lines stay in order
+                _lastWrite = _lastWrite.ContinueWith(t => WriteLineDelegate(line), TaskScheduler.Default); //# default thread pool task.
         }
+
+        private Task _lastWrite = Task.CompletedTask;
 
         public void WarningLine(String msg)
         {

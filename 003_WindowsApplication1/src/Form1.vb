@@ -439,7 +439,9 @@ Public Class Form1
                     PixelNum(i) = -1 ' Means there is no pixel
                 Next
                 For i = 0 To LastPixel
-                    If WLCal(i) <> 0 Then
+                    ' A wavelength outside the table (negative, 1200 or more, or NaN) gets no
+                    ' entry, so the calibration check below still runs.
+                    If WLCal(i) > 0 AndAlso WLCal(i) < PixelNum.GetUpperBound(0) Then
                         ' Adding 0.5 before Fix rounds to the nearest nanometre: 532.6 maps to
                         ' index 533. When several pixels round to the same nanometre, the highest
                         ' pixel overwrites the others.
@@ -458,7 +460,7 @@ Public Class Form1
                 End If
 
                 ' Set Graph limits
-                GraphMinnm = CInt(Fix(Math.Max(AmpCal.StartWL, StartWL) / 10 * 10))
+                GraphMinnm = CInt(Int(Math.Max(AmpCal.StartWL, StartWL) / 10) * 10)
 
                 ' An EndWL of 0 means no amplitude calibration file is loaded. The maximum is
                 ' rounded up past the next multiple of 10: 1003.7 gives 1010, and an exact 1000
@@ -584,10 +586,13 @@ Public Class Form1
             ' Adjust by the integration time
             Dim ITAdjust As Double = AmpCal.IT / CSng(NUDIT.Value)
             ' Counts scale with integration time, so a file taken at 100 ms applied to a 20 ms
-            ' scan gives ITAdjust = 5. AmpCal.Amplitudes is indexed by pixel, so the file needs at
-            ' least LastPixel + 1 points.
+            ' scan gives ITAdjust = 5. The file's amplitudes are first interpolated onto the
+            ' pixels' wavelengths, whatever its own wavelength grid.
+            Dim AmpCalOnPixels As StrNA
+            AmpCalOnPixels.NewAmplitudes = New Single(1023) {}
+            Interpolate2(AmpCal.Wavelengths, AmpCal.Amplitudes, AmpCal.Points, WLCal, AmpCalOnPixels, LastPixel + 1)
             For i = 0 To LastPixel
-                amplitudes(i) *= CSng(ITAdjust * AmpCal.Amplitudes(i))
+                amplitudes(i) *= CSng(ITAdjust * AmpCalOnPixels.NewAmplitudes(i))
             Next
             ' Calculate Radiometry to show
             errorcode = RadiometryCalc2(WLCal, amplitudes, LastPixel + 1, Radiometric)
@@ -619,9 +624,15 @@ Public Class Form1
             errorcode = SpectralAnalysis_RadiantFlux(WLCal, amplitudes, LastPixel + 1, 0, CIExyz, 0, Nothing, Nothing, 0, Nothing, Nothing, 0, RadiantAnalysis)
             ' CIExyz from the previous step is passed in as the dominant wavelength reference, so
             ' that step must run first.
-            TBRadiantFlux.Text = RadiantAnalysis.radiantFlux.ToString
-            TBCCT.Text = RadiantAnalysis.CCT.Kelvin.ToString
-            TBCRI.Text = RadiantAnalysis.CRI.Ra.ToString
+            If errorcode <> 1 Then
+                TBRadiantFlux.Text = "Error"
+                TBCCT.Text = "Error"
+                TBCRI.Text = "Error"
+            Else
+                TBRadiantFlux.Text = RadiantAnalysis.radiantFlux.ToString
+                TBCCT.Text = RadiantAnalysis.CCT.Kelvin.ToString
+                TBCRI.Text = RadiantAnalysis.CRI.Ra.ToString
+            End If
 
             ' Calculate UCS 1976 u' v' coordinates
             errorcode = TristimulusXYZToUCS1976uv(TriStim, u_v)
@@ -715,9 +726,9 @@ Public Class Form1
                     SpecData.IT = Single.Parse(RecData.Substring(0, RecData.IndexOf(" ")))
                 End If
             Next i
-            SpecData.StartWL = Single.Parse(LineInput(1))
-            SpecData.WLStep = Single.Parse(LineInput(1))
-            SpecData.EndWL = Single.Parse(LineInput(1))
+            SpecData.StartWL = Single.Parse(LineInput(fileNum))
+            SpecData.WLStep = Single.Parse(LineInput(fileNum))
+            SpecData.EndWL = Single.Parse(LineInput(fileNum))
 
             ' A second value of 10 or less is a wavelength step in nm. Anything larger is a point
             ' count in the older "wavelength,amplitude" layout.
@@ -800,10 +811,10 @@ Public Class Form1
                 PrintLine(fileNum, WLCal(i) & "," & Convert.ToString(amplitudes(i)))
             Next
 
-            FileClose(1)
+            FileClose(fileNum)
         Catch
             Try
-                FileClose(1)
+                FileClose(fileNum)
             Catch
 
             End Try
@@ -902,6 +913,8 @@ Public Class Form1
             ' Set the integration time before performing the scans
             errorcode = CInt(Fix(GSDACQSetIntegrationTime(CSng(NUDIT.Value))))
             If errorcode <> NUDIT.Value Then
+                continuousScan = False
+                BScanContinuous.Text = "Continuous Scan"
                 MessageBox.Show("Unable to set integration time [" & Convert.ToString(errorcode) & "]")
                 Exit Sub
             End If
@@ -916,6 +929,8 @@ Public Class Form1
             ScanCount += 1
             errorcode = GSDACQCompleteScan3(CInt(If(CBCollectBackground.Checked, 1, 0)), 1, CInt(Fix(NUDShutterDelay.Value)), 0, 0, 0, Nothing, MinBackgroundCounts, MaxBackgroundCounts, MinSpectralScanCounts, MaxSpectralScanCounts)
             If errorcode <> 1 Then
+                continuousScan = False
+                BScanContinuous.Text = "Continuous Scan"
                 MessageBox.Show("Error performing spectral scan [" & Convert.ToString(errorcode) & "]")
                 Exit Sub
             End If

@@ -56,12 +56,10 @@ namespace IxnoTix.Tests
                 Assert.Equal("d", ini.GetValue("Main", "no value line", "d"));
 
                 File.WriteAllLines("extra.txt", new[] { "; settings", "512;Defective Pixel", "plain line" });
-                ini.AppendTxtFile("extra.txt", "Extra");   // the file name is kept, so name it first
-                Assert.Null(ini.GetString("Extra", "512"));
-                var txt = new IniFile();
-                txt.AppendTxtFile("extra.txt", "Extra");
-                Assert.Equal("Defective Pixel", txt.GetString("Extra", "512"));
-                Assert.Single(txt.GetSection("Extra"));
+                ini.AppendTxtFile("extra.txt", "Extra");
+                Assert.Equal("in.ini", ini.GetFilename());   // the ini keeps its own name
+                Assert.Equal("Defective Pixel", ini.GetString("Extra", "512"));
+                Assert.Single(ini.GetSection("Extra"));
             }
         }
 

@@ -32,11 +32,12 @@ namespace IxnoTix.Tests
         [Fact]
         public void BoxcarAveragesNeighboursAndRefusesAWidthOutOfRange()
         {
-            var data = new float[] { 0, 0, 3, 0, 0, 6 };
+            var data = new float[] { 0, 0, 3, 0, 0, 6, 0, 0, 0 };
             Assert.Equal(1, ObraTorClass.BoxcarAveraging(data, 3));
-            Assert.Equal(new float[] { 0, 1, 1, 1, 2, 6 }, data);
+            Assert.Equal(new float[] { 0, 1, 1, 1, 2, 2, 2, 0, 0 }, data);
             Assert.Equal(-2, ObraTorClass.BoxcarAveraging(data, 1));
-            Assert.Equal(-2, ObraTorClass.BoxcarAveraging(data, 11));
+            Assert.Equal(-2, ObraTorClass.BoxcarAveraging(new float[40], 11));
+            Assert.Equal(-1, ObraTorClass.BoxcarAveraging(new float[3], 10));   // shorter than three widths
         }
 
         [Fact]
@@ -64,6 +65,25 @@ namespace IxnoTix.Tests
             Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, same, wl));
             Assert.Equal(xa, same);
             Assert.Equal(-1, ObraTorClass.Interpolate(xa, wl, ra, new typ_wlinfo { start = 400, end = 410, step = 5 }));
+
+            var halfStep = new float[8];   // the same step, half a step along
+            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, halfStep, new typ_wlinfo { start = 402.5f, end = 437.5f, step = 5 }));
+            for (int i = 0; i < 8; i++)
+                Assert.Equal(2 * (402.5 + 5 * i), halfStep[i], 2);
+            var inside = new float[7];     // whole steps inside the source
+            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, inside, new typ_wlinfo { start = 405, end = 435, step = 5 }));
+            Assert.Equal(xa.Skip(1).Take(7), inside);
+
+            var before = new float[9];     // near targets before the source are extrapolated, far ones left
+            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, before, new typ_wlinfo { start = 380, end = 420, step = 5 }));
+            Assert.Equal(0, before[0]);
+            for (int i = 2; i < 9; i++)
+                Assert.Equal(2 * (380 + 5 * i), before[i], 2);
+            var farBefore = new float[9];
+            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, farBefore, new typ_wlinfo { start = 372.5f, end = 412.5f, step = 5 }));
+            Assert.Equal(0, farBefore[0]);
+            for (int i = 3; i < 9; i++)
+                Assert.Equal(2 * (372.5 + 5 * i), farBefore[i], 2);
         }
 
         [Fact]
@@ -78,8 +98,8 @@ namespace IxnoTix.Tests
                 Assert.Equal(wlb[i] * wlb[i] - 2 * wlb[i], yb[i], 3);
             Assert.Equal(-1, ObraTorClass.Interpolate2(wla, ya, 3, wlb, ref yb, 4));
 
-            float y = 0, dy = 0;   // points 1 to n of the arrays
-            Assert.Equal(1, ObraTorClass.PolynomialInt(new float[] { 99, 1, 2, 3 }, new float[] { 99, 1, 4, 9 }, 3, 2.5f, ref y, ref dy));
+            float y = 0, dy = 0;   // the n points of the arrays
+            Assert.Equal(1, ObraTorClass.PolynomialInt(new float[] { 1, 2, 3 }, new float[] { 1, 4, 9 }, 3, 2.5f, ref y, ref dy));
             Assert.Equal(6.25f, y, 4);
             Assert.Equal(0, ObraTorClass.PolynomialInt(new float[2], new float[2], 0, 1, ref y, ref dy));
         }

@@ -107,6 +107,7 @@ namespace IxnoTix.Tests
                 RadomaDataClass dark = rad.SimpleScan();   // the electronic shutter is on after OpenComm
                 Assert.Equal(2048, dark.iLength);
                 Assert.Equal(Dark, dark.stats().max);
+                Assert.Equal(Dark, dark.stats().min);   // the whole image is captured
 
                 rad.SetElectronicShutter(true);
                 RadomaDataClass light = rad.SimpleScan(false);
@@ -129,9 +130,12 @@ namespace IxnoTix.Tests
             rad.OpenComm();
             try
             {
+                rad.SetIntegrationTime(200);
                 rad.SetTriggerMode(Radoma1220Class.DCAM_TRIGMODE_EXT_EDGE);
+                var watch = System.Diagnostics.Stopwatch.StartNew();
                 var ex = Assert.Throws<Exception>(() => rad.SimpleScan());
                 Assert.Contains("Timeout", ex.Message);
+                Assert.True(watch.ElapsedMilliseconds >= 200);   // the exposure is waited for
             }
             finally { rad.CloseComm(); }
         }
@@ -209,6 +213,8 @@ namespace IxnoTix.Tests
         {
             var rad = new Legacy1220Class(0) { ShutterEnabled = true };
             rad.COMPort.PortName = "COM1";   // no serial port
+            int told = 0;
+            rad.ScanCompleteListeners.Add(new ScanListener(() => told++));
             rad.OpenComm();
             try
             {
@@ -217,6 +223,8 @@ namespace IxnoTix.Tests
                 Assert.Equal(10, rad.GetIntegrationTime());
                 rad.SetTriggerMode(1); rad._TriggerMode = 0;
                 Assert.Equal(1, rad.GetTriggerMode());
+                Assert.Throws<Exception>(() => rad.SimpleScan());   // no trigger comes
+                Assert.Equal(0, told);
                 rad.SetTriggerMode(0);
                 rad.SetTriggerPolarity(1); rad._TriggerPolarity = 0;
                 Assert.Equal(1, rad.GetTriggerPolarity());
@@ -224,7 +232,7 @@ namespace IxnoTix.Tests
                 RadomaDataClass light = rad.SimpleScan();
                 Assert.Equal(2048, light.iLength);
                 Assert.Equal(10, light.integrationMs);
-                Assert.True(light.stats().max > 10 * Dark);
+                Assert.InRange(light.stats().max - Dark, 19000, 20000);   // 10 ms of light
                 Assert.True(rad.MultiUnitStart());
                 Assert.Equal(light.Amplitudes, rad.MultiUnitFinish().Amplitudes);
 

@@ -88,6 +88,8 @@ namespace IxnoTix.Tests
                 var saved = new Radoma1220Class(0) { ShutterEnabled = true, NDEnabled = true };
                 saved.ScanSettings.IntegrationTime = 12;
                 saved.BadPixelLocation[0] = 77;
+                saved._SensorGain = 3;
+                saved._TriggerPolarity = Radoma1220Class.DCAM_TRIGPOL_NEGATIVE;
                 saved.COMPort.PortName = "COM7";   // no serial port
                 saved.calibration.calWave.sWPC = new double[] { 350, 0.3, 0, 0, 0 };
                 saved.SaveSettings();
@@ -107,6 +109,8 @@ namespace IxnoTix.Tests
                 {
                     Assert.Equal(12, loaded.GetIntegrationTime(), 3);
                     Assert.Equal(2048, loaded.GetScanData().iLength);
+                    Assert.Equal(3, loaded.GetSensorGain());   // read from the unit
+                    Assert.Equal(Radoma1220Class.DCAM_TRIGPOL_NEGATIVE, loaded.GetTriggerPolarity());
                 }
                 finally { loaded.CloseComm(); }
             }

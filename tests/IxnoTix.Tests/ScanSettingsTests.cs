@@ -62,7 +62,7 @@ namespace IxnoTix.Tests
             Assert.Equal(50000, read.MaximumCount);
             read.UpdateFromXml(new XElement("ScanSettings", new XElement("MaximumCount", "many")));
             Assert.Equal(50000, read.MaximumCount);
-            Assert.Equal(CalibrationEnum.NONE, read.ApplyCalibration);
+            Assert.Equal(CalibrationEnum.CAL_WAVE, read.ApplyCalibration);
         }
 
         [Fact]

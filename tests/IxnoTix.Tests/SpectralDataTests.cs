@@ -79,6 +79,7 @@ namespace IxnoTix.Tests
                 Assert.Equal(8, back.integrationMs);
                 Assert.Equal("uW", back.AmpUnits);
                 Assert.Equal("nm", back.WaveUnits);
+                Assert.ThrowsAny<IOException>(() => data.SaveAs("scan.sp/into a file"));
             }
         }
 
@@ -186,6 +187,11 @@ namespace IxnoTix.Tests
             Assert.Equal(6, back.integrationMs);
             Assert.Equal("uW", back.AmpUnits);
             Assert.Equal(data.dttmStart.ToString(), back.dttmStart.ToString());
+
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try { Assert.Equal(data.Wavelengths, RadomaDataClass.FromXml(xml).Wavelengths); }   // decimal comma
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
 
             Assert.Null(RadomaDataClass.FromXml(null));
             Assert.Throws<Exception>(() => RadomaDataClass.FromXml(new XElement("Other")));

@@ -56,6 +56,23 @@ Public Class CalibratedScanTests
     End Sub
 
     <Fact>
+    Public Sub ACalibrationOnACoarserGridIsAppliedByWavelength()
+        Using driver As New FormDriver()
+            Dim form As Form1 = driver.Form
+            driver.Connect()
+            driver.Click("BScan")
+            Dim counts = form.amplitudes.Take(1024).ToArray()
+            Dim grid = Enumerable.Range(0, 81).Select(Function(i) 380.0F + 5 * i).ToArray()
+            Dim cal = driver.WriteSpectrum("coarse.sp", grid, grid.Select(Function(wl) wl / 1000).ToArray(), 20, "uW/nm")
+            driver.ClickThroughFileDialog("BBrowse", cal)
+            driver.Click("BScan")
+            For i As Integer = 0 To 1023
+                Assert.InRange(form.amplitudes(i) / (counts(i) * form.WLCal(i) / 1000), 0.9999, 1.0001)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NarrowBandHasItsDominantWavelengthAtItsPeak()
         Using driver As New FormDriver()
             CalibratedScan(driver, Function(wl) CSng(Math.Exp(-((wl - 520) / 2) ^ 2)))

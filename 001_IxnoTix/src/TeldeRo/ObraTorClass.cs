@@ -120,7 +120,7 @@ namespace TeldeRo
         /// <returns></returns>
         public static Int32 BoxcarAveraging(float[] data, int boxCarWidth)
         {
-            if (data.Length < 2 && data.Length > (boxCarWidth * 3))
+            if (data.Length < 2 || data.Length < (boxCarWidth * 3))
             {
                 return -1;// means error
             }
@@ -251,10 +251,10 @@ namespace TeldeRo
                 x = (wl.end - rwl.end) / wl.step;
                 if (wl_i >= 0 && x >= 0)
                 {
-                    if ((rwl.start + rwl.step * (int)(wl_i) - rwl.start < 0.000001) &&
-                        (rwl.end + rwl.step * (int)x - wl.end < 0.000001))
+                    if ((Math.Abs(wl.start + wl.step * (int)(wl_i) - rwl.start) < 0.000001) &&
+                        (Math.Abs(rwl.end + rwl.step * (int)x - wl.end) < 0.000001))
                     {
-                        for (int i = (int)wl_i; i < rwl.WLNumPts(); i++)
+                        for (int i = (int)wl_i; i < rwl.WLNumPts() + (int)wl_i; i++)
                         {
                             ra[i - (int)wl_i] = (float)xa[i];
                         }
@@ -274,9 +274,9 @@ namespace TeldeRo
             {
                 wl_i = rwl.start + rwl.step * i;
                 x = (wl_i - wl.start) / wl.step;
-                if (x != (int)x)
+                if (x != (int)x || x < 0 || k <= x)
                 {
-                    // Interpolate only if the value is not exact
+                    // Interpolate only if the value is not exact or lies outside the source
                     // Decide which points should we use to interpolate the data.   
 
                     m = (int)((wl_i - wl.start) / wl.step);
@@ -292,7 +292,7 @@ namespace TeldeRo
                         count++;
                     }
 
-                    ret = PolynomialInt(pol_x, pol_y, n - j, wl_i,
+                    ret = PolynomialInt(pol_x, pol_y, n - j + 1, wl_i,
                                                         ref ra[i], ref dy);
 
                 }
@@ -362,9 +362,9 @@ namespace TeldeRo
                     {
                         int n1 = (nearest_index - 3 >= 0) ? nearest_index - 3 : 0;
                         int n2 = (nearest_index + 3 < lengtha) ? nearest_index + 3 : lengtha - 1;
-                        ret = PolynomialInt(new ArraySegment<float>(wla, n1, (n2 - n1) + 1),
+                        ret = Math.Min(ret, PolynomialInt(new ArraySegment<float>(wla, n1, (n2 - n1) + 1),
                             new ArraySegment<float>(ya, n1, (n2 - n1) + 1),
-                            n2 - n1, wlb[i], ref yb[i], ref Dy);
+                            (n2 - n1) + 1, wlb[i], ref yb[i], ref Dy));
                     }
                 }
             }
@@ -397,28 +397,28 @@ namespace TeldeRo
             Int32 n, float x, ref float y, ref float dy)
         {
             Int32 ns = 1;
+            if (n < 1)
+                return 0;                                 // problem
+
             float[] c = new float[n + 1];
             float[] d = new float[n + 1];
             float f, g, h;
             float ho;
 
-            if (n < 1)
-                return 0;                                 // problem
-
-            float dif = (float)Math.Abs(x - xa[1]);
+            float dif = (float)Math.Abs(x - xa[0]);
 
             for (int i = 1; i <= n; i++)
             {
                 float dift;
-                if ((dift = (float)Math.Abs(x - xa[i])) < dif)
+                if ((dift = (float)Math.Abs(x - xa[i - 1])) < dif)
                 {
                     ns = i;
                     dif = dift;
                 }
-                c[i] = ya[i];
-                d[i] = ya[i];
+                c[i] = ya[i - 1];
+                d[i] = ya[i - 1];
             }
-            y = ya[ns--];
+            y = c[ns--];
             f = 0;
             g = 0;
             h = 0;
@@ -428,8 +428,8 @@ namespace TeldeRo
             {
                 for (int i = 1; i <= n - m; i++)
                 {
-                    f = xa[i] - x;           // condition 
-                    g = xa[i + m] - x;
+                    f = xa[i - 1] - x;           // condition 
+                    g = xa[i + m - 1] - x;
                     h = c[i + 1] - d[i];
                     ho = f - g;
                     if (Math.Abs(ho) < 1.0e-18)
