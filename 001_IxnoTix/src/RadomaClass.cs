@@ -75,6 +75,7 @@ namespace IxnoTix
                 _settingsFilename = ini.GetFilename();
             }
             List<string> itemList = ini.GetList(sectionname, "defectivePixelList");
+            // a listed set replaces the previous one whole; without the key it stays
             for (int i = 0; 0 < itemList.Count && i < BadPixelLocation.Length; i++)
                 BadPixelLocation[i] = -1;
             for (int i = 0; i < itemList.Count; i++)

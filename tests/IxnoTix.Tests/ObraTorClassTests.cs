@@ -80,10 +80,10 @@ namespace IxnoTix.Tests
             for (int i = 2; i < 9; i++)
                 Assert.Equal(2 * (380 + 5 * i), before[i], 2);
             var farBefore = new float[9];
-            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, farBefore, new typ_wlinfo { start = 372.5f, end = 412.5f, step = 5 }));
+            Assert.Equal(1, ObraTorClass.Interpolate(xa, wl, farBefore, new typ_wlinfo { start = 367.5f, end = 407.5f, step = 5 }));
             Assert.Equal(0, farBefore[0]);
-            for (int i = 3; i < 9; i++)
-                Assert.Equal(2 * (372.5 + 5 * i), farBefore[i], 2);
+            for (int i = 4; i < 9; i++)
+                Assert.Equal(2 * (367.5 + 5 * i), farBefore[i], 2);
         }
 
         [Fact]
