@@ -431,7 +431,7 @@ namespace IxnoTix
 
         public override void ReadSettingsFromHardware()
         {
-            var tmp = GS1220_GetSettings();
+            GS1220_GetSettings();
             _SensorGain = GS1220_GetGain();
             _SensorOffset = GS1220_GetOffset();
             // Not able to get EXPOSURE TIME (fast mode)
@@ -531,17 +531,15 @@ namespace IxnoTix
 
         private static string GetString(byte[] bytes)
         {
-            int num = 0;
-            for (num = 0; num < bytes.Length; num++)
+            int n = 0;
+            for (n = 0; n < bytes.Length; n++)
             {
-                if (bytes[num] == 0)
+                if (bytes[n] == 0)
                 {
                     break;
                 }
             }
-            string name1 = Encoding.UTF8.GetString(bytes, 0, num).Trim();
-
-            return name1;
+            return Encoding.UTF8.GetString(bytes, 0, n).Trim();
         }
     }
 }

@@ -1799,7 +1799,7 @@ namespace IxnoTix
                 {
                     throw new Exception("Radoma1220Class.DcamGetElectronicShutter() error: " + GetCameraErrorMessage());
                 }
-                result = (mode == DCAM_CCDESHUTTER_OFF) ? true : false;
+                result = (mode == DCAM_CCDESHUTTER_OFF);
             }
             _ElectronicShutterState = result ? CCDSHUTTEREnum.DCAM_CCDESHUTTER_OFF : CCDSHUTTEREnum.DCAM_CCDESHUTTER_ON;
             return result;
@@ -1984,8 +1984,7 @@ namespace IxnoTix
                     break;
                 }
             }
-            string str = System.Text.Encoding.UTF8.GetString(bytes, 0, n).Trim();
-            return str;
+            return System.Text.Encoding.UTF8.GetString(bytes, 0, n).Trim();
         }
 
         /// <summary>

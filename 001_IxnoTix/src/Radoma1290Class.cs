@@ -117,7 +117,7 @@ namespace IxnoTix
 			retVal = mysdacq32mp.ParaSetMapping (ref _channelID, 1, _deviceID);    //SetMapping for ConnModId
 			retVal = mysdacq32mp.ParaGetIntegrationTimeLimits (ref GS1290DevInfo.minIT_ms, ref GS1290DevInfo.maxIT_ms, _deviceID); //necessary for checking which 'extended mode' must be used...
 
-			it = (double)ScanSettings.IntegrationTime;
+			it = ScanSettings.IntegrationTime;
 			retVal = mysdacq32mp.GetStoredIntegrationtime (ref _channelID, ref it);
 			ScanSettings.IntegrationTime = (float)it;
 
@@ -161,7 +161,7 @@ namespace IxnoTix
 			if (ms < 6500.0) {
 				//normal mode using double up to 6500ms
 				if(ms < 3) ms= 3; //min value
-				dValue = (double)ms;
+				dValue = ms;
 				retVal = mysdacq32mp.ParaSetIntegrationTime(ref dValue, _deviceID);               //normal mode using double, up to 6.5s
 				ms = (float)dValue;
 			}
@@ -169,7 +169,7 @@ namespace IxnoTix
 			{
 				iValue = (int)ms;
 				retVal = mysdacq32mp.ParaSetIntegrationTime2(ref iValue, _deviceID);              //extended 1 mode using int, up to 65s
-				ms = (float)iValue;
+				ms = iValue;
 			} else {
 				if (520000 < ms) {
 					// cap the integration time at "max" value
@@ -177,7 +177,7 @@ namespace IxnoTix
 				}
 				iValue = (int)ms;
 				retVal = mysdacq32mp.ParaSetIntegrationTime3(ref iValue, _deviceID);              //extended 2 mode using int, up to max int = 520s = 520000ms
-				ms = (float)iValue;
+				ms = iValue;
 			}
 
 			ScanSettings.IntegrationTime = ms;

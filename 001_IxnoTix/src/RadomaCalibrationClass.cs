@@ -21,8 +21,8 @@ namespace IxnoTix
         {
             calWave.ReadIni(ini, section);
 
-            AmpCalFilename = ini.GetString(section, "AmplitudeCalibrationFilename", ini.GetString(section, "AmplitudeCalibrationFilename"));
-            StdFilename = ini.GetString(section, "StandardCalibrationFileName", ini.GetString(section, "StandardCalibrationFileName"));
+            AmpCalFilename = ini.GetString(section, "AmplitudeCalibrationFilename");
+            StdFilename = ini.GetString(section, "StandardCalibrationFileName");
             LoadAmplitudeCalibration(AmpCalFilename);
             LoadStandardFile(StdFilename);
         }

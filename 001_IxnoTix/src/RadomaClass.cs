@@ -83,8 +83,7 @@ namespace IxnoTix
                 if (i >= MAXDEFECTIVEPIXELS)
                     break;
                 try { 
-                    int bad_pixel = int.Parse(itemList[i]);
-                    BadPixelLocation[i] = bad_pixel;
+                    BadPixelLocation[i] = int.Parse(itemList[i]);
                 }
                 catch(Exception ex)
                 {

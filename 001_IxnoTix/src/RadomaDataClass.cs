@@ -24,7 +24,7 @@ namespace IxnoTix
             Wavelengths = new float[size];
             for (int i = 0; i < Wavelengths.Length; i++)
             {
-                Wavelengths[i] = (float)i;
+                Wavelengths[i] = i;
                 Amplitudes[i] = 0;
             }
         }
@@ -333,11 +333,8 @@ namespace IxnoTix
             for (int i = 0; i < iLength; i++)
             {
                 XElement point = new XElement("Point");
-                float wavelength = Wavelengths[i];
-                float amplitude = Amplitudes[i];
-
-                point.SetAttributeValue("Wavelength", wavelength);
-                point.SetAttributeValue("Amplitude", amplitude);
+                point.SetAttributeValue("Wavelength", Wavelengths[i]);
+                point.SetAttributeValue("Amplitude", Amplitudes[i]);
                 ret.Add(point);
             }
             return ret;

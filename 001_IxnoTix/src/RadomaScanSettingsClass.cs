@@ -50,8 +50,7 @@ namespace IxnoTix
         //---------------------------------------------------
         public virtual string GetFileStatus()
         {
-            string returnStatus = GetFileStatus(Filename);
-            return returnStatus;
+            return GetFileStatus(Filename);
         }
         public static string GetFileStatus(string filename)
         {
@@ -146,10 +145,10 @@ namespace IxnoTix
                                     ApplySpectralBandLimit = (value != "0");
 
                                 else if (key.Contains("WELBETIX Spectral Band Limit Start Wavelength"))
-                                    SpectralBandLimitStart = (float)float.Parse(value);
+                                    SpectralBandLimitStart = float.Parse(value);
 
                                 else if (key.Contains("WELBETIX Spectral Band Limit End Wavelength"))
-                                    SpectralBandLimitEnd = (float)float.Parse(value);
+                                    SpectralBandLimitEnd = float.Parse(value);
 
                                 else if (key.Contains("WELBETIX Auto ET - Target Counts"))
                                     MaximumCount = int.Parse(value);

@@ -155,7 +155,7 @@ namespace IxnoTix
                     for (int i = 0; i < iLength; i++)
                     {
                         Amplitudes[i] = float.Parse(file.ReadLine());
-                        Wavelengths[i] = (float)(StartWL + (WLStep * i));
+                        Wavelengths[i] = StartWL + (WLStep * i);
                     }
                 }
                 else

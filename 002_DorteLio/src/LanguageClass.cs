@@ -223,7 +223,7 @@ namespace DorteLio
         public string GetWord(string word)
         {
             if (ContainsKey(word))
-                return ((Dictionary<string, string>)this)[word];
+                return this[word];
             return word;
         }
     }

@@ -420,7 +420,6 @@ Public Class Form1
 
                 ' The active length is a count, so 1024 active pixels give LastPixel = 1023.
                 LastPixel = GSDACQGetArrayActiveLength() - 1
-                Dim WL As Single
                 ' StartWL is pixel 0 and EndWL ends up as WLCal(LastPixel).
                 StartWL = CSng(WavelengthForPixelFromPolyCal(GSDACQ.spdata.scoCoeffs, order, 0))
 
@@ -428,8 +427,7 @@ Public Class Form1
 
                 For i = 0 To LastPixel
                     WLCal(i) = CSng(WavelengthForPixelFromPolyCal(GSDACQ.spdata.scoCoeffs, order, i))
-                    WL = WLCal(i)
-                    EndWL = WL
+                    EndWL = WLCal(i)
                 Next
                 TBStartWL.Text = StartWL.ToString
                 TBEndWL.Text = EndWL.ToString
@@ -554,7 +552,7 @@ Public Class Form1
 
         ' The checkbox asks the driver to take and subtract its own background. Averages are 1,
         ' all filter widths are 0, and no defective pixel list is passed.
-        errorcode = GSDACQCompleteScan3(CInt(If(CBCollectBackground.Checked, 1, 0)), 1, CInt(Fix(NUDShutterDelay.Value)), 0, 0, 0, Nothing, MinBackgroundCounts, MaxBackgroundCounts, MinSpectralScanCounts, MaxSpectralScanCounts)
+        errorcode = GSDACQCompleteScan3(If(CBCollectBackground.Checked, 1, 0), 1, CInt(Fix(NUDShutterDelay.Value)), 0, 0, 0, Nothing, MinBackgroundCounts, MaxBackgroundCounts, MinSpectralScanCounts, MaxSpectralScanCounts)
 
         If errorcode <> 1 Then
             MessageBox.Show("Error performing spectral scan [" & Convert.ToString(errorcode) & "]")
@@ -862,7 +860,7 @@ Public Class Form1
 
             ' Set Graph limits
             GraphMinnm = CInt(Int(Math.Max(CShort(Fix(AmpCal.StartWL)), CShort(Fix(StartWL))) / 10) * 10)
-            GraphMaxnm = Convert.ToInt32(Convert.ToInt32(Int(Math.Min(CShort(Fix(AmpCal.EndWL)), CShort(Fix(EndWL))) / 10 + 1)) * 10)
+            GraphMaxnm = Convert.ToInt32(Int(Math.Min(CShort(Fix(AmpCal.EndWL)), CShort(Fix(EndWL))) / 10 + 1)) * 10
         End If
 
     End Sub
@@ -927,7 +925,7 @@ Public Class Form1
             ' Without DoEvents the stop click could never be processed while the loop runs.
             Application.DoEvents()
             ScanCount += 1
-            errorcode = GSDACQCompleteScan3(CInt(If(CBCollectBackground.Checked, 1, 0)), 1, CInt(Fix(NUDShutterDelay.Value)), 0, 0, 0, Nothing, MinBackgroundCounts, MaxBackgroundCounts, MinSpectralScanCounts, MaxSpectralScanCounts)
+            errorcode = GSDACQCompleteScan3(If(CBCollectBackground.Checked, 1, 0), 1, CInt(Fix(NUDShutterDelay.Value)), 0, 0, 0, Nothing, MinBackgroundCounts, MaxBackgroundCounts, MinSpectralScanCounts, MaxSpectralScanCounts)
             If errorcode <> 1 Then
                 continuousScan = False
                 BScanContinuous.Text = "Continuous Scan"

@@ -97,7 +97,7 @@ namespace TeldeRo
 
             moment.averagedeviation /= n;
             moment.variance = (moment.variance - (eps * eps) / n) / (n - 1);
-            var_root = (float)Math.Sqrt((double)moment.variance);
+            var_root = (float)Math.Sqrt(moment.variance);
             moment.standarddeviation = var_root;                    // std. deviation
 
             if (0.0 < moment.variance)
@@ -256,7 +256,7 @@ namespace TeldeRo
                     {
                         for (int i = (int)wl_i; i < rwl.WLNumPts() + (int)wl_i; i++)
                         {
-                            ra[i - (int)wl_i] = (float)xa[i];
+                            ra[i - (int)wl_i] = xa[i];
                         }
                         return 1;
                     }
@@ -405,12 +405,12 @@ namespace TeldeRo
             float f, g, h;
             float ho;
 
-            float dif = (float)Math.Abs(x - xa[0]);
+            float dif = Math.Abs(x - xa[0]);
 
             for (int i = 1; i <= n; i++)
             {
                 float dift;
-                if ((dift = (float)Math.Abs(x - xa[i - 1])) < dif)
+                if ((dift = Math.Abs(x - xa[i - 1])) < dif)
                 {
                     ns = i;
                     dif = dift;
