@@ -271,7 +271,7 @@ namespace IxnoTix
         {
             LoadSettings(filename);
         }
-        public Legacy1220Class(DorteLio.IniFile ini, string section = "Radoma") : this()
+        public Legacy1220Class(DorteLio.IniFile ini, string section = DEFAULTSECTIONNAME) : this()
         {
             sectionname = section;
             ReadIni(ini);

@@ -240,7 +240,7 @@ namespace IxnoTix
                 LoadSettings(filename);
         }    
 
-        public Legacy1290Class(IniFile ini, string section="Radoma")
+        public Legacy1290Class(IniFile ini, string section=DEFAULTSECTIONNAME)
             : this()
         {
             sectionname = section;

@@ -541,8 +541,7 @@ namespace IxnoTix
         public string FlashDiskVolumeName = "TELSALIA-1220";
 
         /// <summary>
-        /// Byte size of the buffers that receive device strings. ReadIni also uses it as a 100 ms
-        /// pause after writing settings.
+        /// Byte size of the buffers that receive device strings.
         /// </summary>
         private const int BUFSIZE = 100;
         public const int MILLI_TO_MICRO = 1000;
@@ -1161,7 +1160,7 @@ namespace IxnoTix
                 // shutter, since it passes _bShutterIsOpen to OpenShutter.
                 OpenShutter(true);
                 WriteSettingsToHardware();
-                System.Threading.Thread.Sleep(BUFSIZE);
+                System.Threading.Thread.Sleep(100);
             }
         }
 
@@ -1821,7 +1820,7 @@ namespace IxnoTix
         /// </summary>
         protected int msToClockTics(float ms)
         {
-            float clockTics = (ms * 1000f) / EXPOSURETIME_CLOCK_TO_TIME_us;
+            float clockTics = (ms * MILLI_TO_MICRO) / EXPOSURETIME_CLOCK_TO_TIME_us;
             return (int)clockTics;
         }
 
@@ -1847,8 +1846,8 @@ namespace IxnoTix
         /// Maximum exposure counts per mode: 16777206 with MPP off and 16775135 with MPP on. Each
         /// is 16777215 minus the matching line-time offset.
         /// </summary>
-        public const int EXPOSURETIME_MAX_CLKS_NONMPP = 16777215 - LINETIME_OFFSET_NONMPP;
-        public const int EXPOSURETIME_MAX_CLKS_MPP = 16777215 - LINETIME_OFFSET_MPP;
+        public const int EXPOSURETIME_MAX_CLKS_NONMPP = LINETIME_MAX_CLOCKS - LINETIME_OFFSET_NONMPP;
+        public const int EXPOSURETIME_MAX_CLKS_MPP = LINETIME_MAX_CLOCKS - LINETIME_OFFSET_MPP;
 
         /// <summary>
         /// Line-time count limits, and the offsets SetLineTime adds after clamping; 16777215 is the

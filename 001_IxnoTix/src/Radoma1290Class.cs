@@ -24,7 +24,7 @@ namespace IxnoTix
 				{
 					try {
 						_mysdacq32mp = new CSDACQ32MP();
-						_mysdacq32mp.InitLibrary(0, 6, 0);
+						_mysdacq32mp.InitLibrary(0, CSDACQ32MP.PD_USB01, 0);
 						_mysdacq32mp.ErrorMessages(1);
 					}
 					catch (System.DllNotFoundException e) {
@@ -98,7 +98,7 @@ namespace IxnoTix
 			CSDACQ32MP.LLErrorCode myerror;
 			double it;
 
-			retVal = mysdacq32mp.OpenOperationElectronicsDeviceEx(0, 6, _deviceID, 0, 0);
+			retVal = mysdacq32mp.OpenOperationElectronicsDeviceEx(0, CSDACQ32MP.PD_USB01, _deviceID, 0, 0);
 			if (retVal != ERR_OK) {
 				myerror = new CSDACQ32MP.LLErrorCode ();
 				mysdacq32mp.GetErrorCode (ref myerror);
@@ -112,9 +112,9 @@ namespace IxnoTix
 			retVal = mysdacq32mp.InitializeOperationElectronics(0, _deviceID); //0 for standard conn module
 			retVal = mysdacq32mp.HWConfig_ParaGetHWConfigurationEx2 (0, ref GS1290DevInfo.hwsettings, _deviceID); //0 is index
 			Console.WriteLine ("hwsettings = " + GS1290DevInfo.hwsettings.scSensor);
-			retVal = mysdacq32mp.HWConfig_GetSensorParamsEx2 (0, ref GS1290DevInfo.sparams, 1, _deviceID);
+			retVal = mysdacq32mp.HWConfig_GetSensorParamsEx2 (0, ref GS1290DevInfo.sparams, CSDACQ32MP.CHANNEL_1, _deviceID);
 			retVal = mysdacq32mp.AllocRawData (ref _channelID);
-			retVal = mysdacq32mp.ParaSetMapping (ref _channelID, 1, _deviceID);    //SetMapping for ConnModId
+			retVal = mysdacq32mp.ParaSetMapping (ref _channelID, CSDACQ32MP.CHANNEL_1, _deviceID);    //SetMapping for ConnModId
 			retVal = mysdacq32mp.ParaGetIntegrationTimeLimits (ref GS1290DevInfo.minIT_ms, ref GS1290DevInfo.maxIT_ms, _deviceID); //necessary for checking which 'extended mode' must be used...
 
 			it = ScanSettings.IntegrationTime;
@@ -123,7 +123,7 @@ namespace IxnoTix
 
 			_connected = true;
 			UpdateWaveCalWithInternaleSettings ();
-			retVal = mysdacq32mp.ParaSetSensorWorkMode (0, 1, _deviceID);
+			retVal = mysdacq32mp.ParaSetSensorWorkMode (0, CSDACQ32MP.StartNewScanWithCleaning, _deviceID);
 			retVal = mysdacq32mp.ParaSetAverageNumber (ref GS1290DevInfo.num_averages, _deviceID);
 			retVal = mysdacq32mp.ParaSetDarkCurrentCorrectionMode (ref _channelID, 0);    //No Dark correction
 

@@ -68,7 +68,7 @@ namespace IxnoTix
                 }
             }
         }
-        public string sectionname = "Radoma";
+        public string sectionname = DEFAULTSECTIONNAME;
         public virtual void ReadIni(IniFile ini) {
             if (ini != null)
             {
@@ -238,7 +238,7 @@ namespace IxnoTix
             string result = " v" + version + " (" + buildDateTime.Year.ToString() + "-" + buildDateTime.Month.ToString().PadLeft(2, '0') + "-" + buildDateTime.Day.ToString().PadLeft(2, '0') + ")";
             return result;
         }
-        public static RadomaClass GetRadomaFromIni(IniFile ini, string sectionname = "Radoma")
+        public static RadomaClass GetRadomaFromIni(IniFile ini, string sectionname = DEFAULTSECTIONNAME)
         {
             RadomaClass rad = null;
             string type = ini.GetString(sectionname, "Type");
