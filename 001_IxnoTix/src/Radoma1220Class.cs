@@ -586,7 +586,7 @@ namespace IxnoTix
 
         #endregion
 
-        #region Radoma1220Class constructors, destructors, initializers4
+        #region Radoma1220Class constructors, destructors, initializers
 
         /// <summary>
         /// Timestamps written by MultiUnitStart and MultiUnitFinish. dttmScanStart is the reference
@@ -1574,13 +1574,13 @@ namespace IxnoTix
             // clocks; 0.001 ms gives 6, raised to 12 (about 0.002 ms). With MPP on, the maximum is
             // 16775135 clocks, about 2796 ms. The maximum depends on the cached _MPPMode, not a
             // fresh read.
-            int ExposureTime_MAX_CLOCKS = _MPPMode ? EXPOSURETIME_MAX_CLKS_MPP : EXPOSURETIME_MAX_CLKS_NONMPP;
+            int maxClocks = _MPPMode ? EXPOSURETIME_MAX_CLKS_MPP : EXPOSURETIME_MAX_CLKS_NONMPP;
             int clockTics = msToClockTics(ms);
             clockTics = (clockTics < EXPOSURETIME_MIN_CLOCKS) ? EXPOSURETIME_MIN_CLOCKS : clockTics;            
             // have to allow for mppMode = 2080 = 2* 1040 clocks which is the readout time.
 
             // correct the IT because we cannot have an exposure longer than the readout (probably could but I am not using MPPMode correctly)
-            clockTics = (ExposureTime_MAX_CLOCKS < clockTics) ? ExposureTime_MAX_CLOCKS : clockTics;
+            clockTics = (maxClocks < clockTics) ? maxClocks : clockTics;
             
             if(printDebugInfo)Console.WriteLine("SetExposureTime(" + ms.ToString("0.000") + "ms (" + clockTics + " clks))...");
             _ExposureTime_ms = ClockTicstoMs(clockTics);
@@ -1662,12 +1662,12 @@ namespace IxnoTix
         {
             if (IsConnected())
             {
-                int usClockTims = 0;
-                if (DcamGetLineTime(_deviceId, ref usClockTims) == 0)
+                int clockTics = 0;
+                if (DcamGetLineTime(_deviceId, ref clockTics) == 0)
                 {
                     throw new Exception("Radoma1220Class.DcamGetLineTime() error: " + GetCameraErrorMessage());
                 }
-                _LineTime_ms = ClockTicstoMs(usClockTims);
+                _LineTime_ms = ClockTicstoMs(clockTics);
             }
             return _LineTime_ms;
         }
@@ -1695,10 +1695,10 @@ namespace IxnoTix
             }
             else
             {
-                int EXPOSURETIME_MAX_CLOCKS = _MPPMode ? EXPOSURETIME_MAX_CLKS_MPP : EXPOSURETIME_MAX_CLKS_NONMPP;
-                if (EXPOSURETIME_MAX_CLOCKS < newClocks)
+                int maxClocks = _MPPMode ? EXPOSURETIME_MAX_CLKS_MPP : EXPOSURETIME_MAX_CLKS_NONMPP;
+                if (maxClocks < newClocks)
                 {
-                    ms = ClockTicstoMs(EXPOSURETIME_MAX_CLOCKS);
+                    ms = ClockTicstoMs(maxClocks);
                 }
             }
             

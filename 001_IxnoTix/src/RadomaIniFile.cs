@@ -72,10 +72,10 @@ namespace IxnoTix
                                 // split at the first comma; the rest of the line is the value.
                                 if (line.Contains(","))
                                 {
-                                    int commad_pos = line.IndexOf(',');
-                                    string name = line.Substring(0, commad_pos);
+                                    int comma_pos = line.IndexOf(',');
+                                    string name = line.Substring(0, comma_pos);
                                     name = name.Trim();
-                                    string value = line.Substring(commad_pos + 1);
+                                    string value = line.Substring(comma_pos + 1);
                                     value = value.Trim();
                                     if (value.StartsWith("\"") && value.EndsWith("\"")) value = value.Substring(1, value.Length - 2);
                                     Put(section, name, value);
